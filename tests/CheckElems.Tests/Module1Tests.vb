@@ -1,5 +1,3 @@
-Imports Xunit
-
 ' Runs Module1 on the FEMAP stand-in: a model of elements 101, 102, 103 and 1003, with the
 ' console as its dialogs and view.
 Public Class Module1Tests
@@ -7,17 +5,17 @@ Public Class Module1Tests
 
     Private ReadOnly folder As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
     Private ReadOnly output As New IO.StringWriter()
-    Private ReadOnly console As IO.TextWriter = System.Console.Out
+    Private ReadOnly standardOut As IO.TextWriter = Console.Out
 
     Public Sub New()
         IO.Directory.CreateDirectory(folder)
         IO.File.WriteAllLines(IO.Path.Combine(folder, "model.txt"), {"101", "102", "103", "1003"})
         Environment.SetEnvironmentVariable("FEMAP_MODEL", IO.Path.Combine(folder, "model.txt"))
-        System.Console.SetOut(output)
+        Console.SetOut(output)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        System.Console.SetOut(console)
+        Console.SetOut(standardOut)
         IO.Directory.Delete(folder, True)
     End Sub
 
@@ -34,7 +32,7 @@ Public Class Module1Tests
 
     <Fact>
     Public Sub NxListingGoesIntoNewGroup()
-        System.Console.SetIn(New IO.StringReader(F06("N X", "TOLERANCE LIMITS  MIN  MAX", "ELEMENT TYPE ID",
+        Console.SetIn(New IO.StringReader(F06("N X", "TOLERANCE LIMITS  MIN  MAX", "ELEMENT TYPE ID",
                                                     "CQUAD4 101 0.2", "CQUAD4 102 0.2", "CBAR 1003 -0.17", "1  PAGE 3")))
         Module1.Main()
         Assert.Contains("Group 1 ""Bad Elements from .F06"": 101, 102, 1003", output.ToString())
@@ -50,7 +48,7 @@ Public Class Module1Tests
 
     <Fact>
     Public Sub EmptyAnswerDoesNothing()
-        System.Console.SetIn(New IO.StringReader(""))
+        Console.SetIn(New IO.StringReader(""))
         Module1.Main()
         ' Only the prompt, which ends no line, is written.
         Assert.DoesNotContain(vbLf, output.ToString())
