@@ -13,7 +13,7 @@ Public Module Session
         End If
         Return New model(From line In IO.File.ReadAllLines(modelFile)
                          Where line.Trim() <> ""
-                         Select Integer.Parse(line.Trim()))
+                         Select Integer.Parse(line))
     End Function
 
 End Module
