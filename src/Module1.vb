@@ -74,18 +74,18 @@ Module Module1
                     End If
 
                     If parsingElementData Then
-                        Dim elemId As Integer
+                        Dim elemId As Integer = 0
                         Try
                             ' The element ID is taken from the second token of the row. For "CBAR
                             ' 1003 ...", this gives 1003.
                             elemId = Int(parts(1))
-                        Catch ex As ArgumentException
+                        Catch ex As Exception
                         End Try
                         ' Found a valid element
                         If femElems.IsAdded(elemId) = zReturnCode.FE_OK Then
                             badElems.Add(elemId)
                             numBadElems += 1
-                        Else
+                        ElseIf elemId <> 0 Then ' a row with no element ID, such as a blank line, is skipped
                             App.feAppMessageBox(
                                 0,
                                 "An element from the .f06 wasn't in the FEM" & ControlChars.NewLine & _

@@ -86,6 +86,15 @@ Public Class Module1Tests
         Assert.Equal(listed, output.ToString().Contains("There were 1 elements added to a new group"))
     End Sub
 
+    ' A row with no element ID, blank or not a number, is no element and is skipped.
+    <Theory>
+    <InlineData("")>
+    <InlineData("CQUAD4 ABNORMAL")>
+    Public Sub RowWithoutElementIdIsSkipped(row As String)
+        Assert.Equal(1, Parse(F06("N X", "TOLERANCE LIMITS", "ELEMENT TYPE ID", row, "CQUAD4 101", "1  PAGE 3")))
+        Assert.Contains("There were 1 elements added to a new group", output.ToString())
+    End Sub
+
     ' Element 999 is not in the model, so reading it would fail the run.
     <Theory>
     <InlineData("1  PAGE 3")>
