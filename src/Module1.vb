@@ -76,9 +76,9 @@ Module Module1
                     If parsingElementData Then
                         Dim elemId As Integer = 0
                         Try
-                            ' The element ID is taken from the second token of the row. For "CBAR
-                            ' 1003 ...", this gives 1003.
-                            elemId = Int(parts(1))
+                            ' The element ID is the second token of an NX row ("CBAR 1003 ...") and
+                            ' the fourth of an MSC row ("* 934 QUAD4 3233 ...").
+                            elemId = Int(parts(If(solverType = "MSC", 3, 1)))
                         Catch ex As Exception
                         End Try
                         ' Found a valid element

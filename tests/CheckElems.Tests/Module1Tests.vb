@@ -41,7 +41,7 @@ Public Class Module1Tests
 
     <Fact>
     Public Sub MscListingGoesIntoNewGroup()
-        Assert.Equal(1, Parse(F06("M S C", "TEST THRESHOLD", "ELEMENT ELEMENT", "TYPE ID", "QUAD4 101 1.5", "HEX8 103 2.0")))
+        Assert.Equal(1, Parse(F06("M S C", "TEST THRESHOLD", "ELEMENT ELEMENT", "TYPE ID", "*  934  QUAD4  101  CTRIA3  ABNORMAL", "*  937  HEX8  103  SOLID-FAILURE")))
         Assert.Contains("Group 1 ""Bad Elements from .F06"": 101, 103", output.ToString())
         Assert.Contains("There were 2 elements added to a new group", output.ToString())
     End Sub
@@ -75,14 +75,14 @@ Public Class Module1Tests
 
     ' The solver's banner picks the layout; its header may have one extra line, not two.
     <Theory>
-    <InlineData("N X", "TOLERANCE LIMITS|MIN MAX|ELEMENT TYPE ID", True)>
-    <InlineData("N X", "TOLERANCE LIMITS|MIN MAX|MIN MAX|ELEMENT TYPE ID", False)>
-    <InlineData("N X", "TEST THRESHOLD|ELEMENT ELEMENT|TYPE ID", False)>
-    <InlineData("M S C", "TEST THRESHOLD|RATIO|ELEMENT ELEMENT|TYPE ID", True)>
-    <InlineData("M S C", "TEST THRESHOLD|RATIO|RATIO|ELEMENT ELEMENT|TYPE ID", False)>
-    <InlineData("M S C", "TOLERANCE LIMITS|ELEMENT TYPE ID", False)>
+    <InlineData("N X", "TOLERANCE LIMITS|MIN MAX|ELEMENT TYPE ID|CQUAD4 102", True)>
+    <InlineData("N X", "TOLERANCE LIMITS|MIN MAX|MIN MAX|ELEMENT TYPE ID|CQUAD4 102", False)>
+    <InlineData("N X", "TEST THRESHOLD|ELEMENT ELEMENT|TYPE ID|CQUAD4 102", False)>
+    <InlineData("M S C", "TEST THRESHOLD|RATIO|ELEMENT ELEMENT|TYPE ID|* 934 QUAD4 102", True)>
+    <InlineData("M S C", "TEST THRESHOLD|RATIO|RATIO|ELEMENT ELEMENT|TYPE ID|* 934 QUAD4 102", False)>
+    <InlineData("M S C", "TOLERANCE LIMITS|ELEMENT TYPE ID|* 934 QUAD4 102", False)>
     Public Sub HeaderStartsListing(solver As String, header As String, listed As Boolean)
-        Parse(F06(solver, header.Split("|"c).Concat({"CQUAD4 102", "1  PAGE 3"}).ToArray()))
+        Parse(F06(solver, header.Split("|"c).Concat({"1  PAGE 3"}).ToArray()))
         Assert.Equal(listed, output.ToString().Contains("There were 1 elements added to a new group"))
     End Sub
 
