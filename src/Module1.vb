@@ -84,7 +84,7 @@ Module Module1
                         ' Found a valid element
                         If femElems.IsAdded(elemId) = zReturnCode.FE_OK Then
                             badElems.Add(elemId)
-                            numBadElems += 1
+                            numBadElems = badElems.Count
                         ElseIf elemId <> 0 Then ' a row with no element ID, such as a blank line, is skipped
                             App.feAppMessageBox(
                                 0,
@@ -176,7 +176,7 @@ Module Module1
                     Next
                     If foundElemSection Then
                         line = reader.ReadLine()
-                        parts = line.Split(New String() {" "}, StringSplitOptions.RemoveEmptyEntries)
+                        parts = If(line, "").Split(New String() {" "}, StringSplitOptions.RemoveEmptyEntries)
                         For Each part In parts
                             If foundElemSection AndAlso Not part.Equals("*") Then
                                 foundElemSection = False
