@@ -39,7 +39,7 @@ Module Module1
 
         Dim parsingElementData As Boolean = False
         Dim foundElemSection As Boolean = False
-        Dim headerPartsRemaining As Boolean = False
+        Dim foundSolver As Boolean = False
         Dim numBadElems As Integer = 0
         Dim solverType As String = ""
         '### 'MSC  N a s t r a n'
@@ -67,7 +67,7 @@ Module Module1
 
                 ' Element rows and tolerance headers are only looked for once the solver banner
                 ' has been seen.
-                If headerPartsRemaining Then
+                If foundSolver Then
                     If parts.Length > 0 AndAlso parts(0).Equals("1") Then
                         ' A page break ends the element data
                         parsingElementData = False
@@ -151,23 +151,23 @@ Module Module1
                 End If
 
                 ' Look for the solver so we know which version of the output to expect
-                If Not headerPartsRemaining AndAlso foundElemSection Then
+                If Not foundSolver AndAlso foundElemSection Then
                     ' The banner letters are spaced out, so the tokens are joined with dots to
                     ' compare the whole line at once.
                     Dim str As String = String.Join(".", parts)
                     '### str is *.*.M.S.C.N.a.s.t.r.a.n.*.*
                     If str.Equals("*.*.M.S.C.N.a.s.t.r.a.n.*.*") Then
-                        headerPartsRemaining = True
+                        foundSolver = True
                         solverType = "MSC"
                     ElseIf str.Equals("*.*.N.X.N.a.s.t.r.a.n.*.*") Then
-                        headerPartsRemaining = True
+                        foundSolver = True
                         solverType = "NX"
                     End If
                 End If
 
                 ' A line made only of "*" tokens, followed by another such line, marks the banner.
                 ' An empty line has no tokens and so passes the first test.
-                If Not headerPartsRemaining AndAlso Not foundElemSection Then
+                If Not foundSolver AndAlso Not foundElemSection Then
                     foundElemSection = True
                     For Each part In parts
                         If foundElemSection AndAlso Not part.Equals("*") Then
